@@ -448,7 +448,7 @@ Module BaseFun
             Dim bin() As Byte
             Dim s As IO.FileStream
             s = IO.File.Open(FileName, FileMode.Open, FileAccess.Read)
-            ReDim bin(s.Length)
+            ReDim bin(s.Length - 1)
             s.Read(bin, 0, s.Length)
             Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
             s.Close()

@@ -1,0 +1,51 @@
+Imports System.IO
+Imports Microsoft.Win32
+Imports 百度后台关键词挖掘工具
+
+Public Class BaseFunTests
+
+    <Fact>
+    Public Sub GetMemoCutsBetweenMarkers()
+        Assert.Equal("12", GetMemo("a[12]b[34]", "[", "]"))
+        Assert.Equal("", GetMemo("a12]b", "[", "]"))
+        Assert.Equal("", GetMemo("a[12b", "[", "]"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveToFileThenLoadFileGivesTheTextBack()
+        Dim file As String = Path.GetTempFileName
+        Dim text As String = "关键词" & vbCrLf & "kw"
+        SaveToFile(text, file)
+        Assert.Equal(text, LoadFile(file))
+        IO.File.Delete(file)
+        Assert.Equal("", LoadFile(""))
+    End Sub
+
+    <Fact>
+    Public Sub CheckinkwsMatchesAnyLineAndCheckinkws1EveryLine()
+        Dim kws As String = "手机" & vbCrLf & vbCrLf & "ca" & vbTab & "se"
+        Assert.True(checkinkws(kws, "phone case"))
+        Assert.False(checkinkws(kws, "phone"))
+        Assert.True(checkinkws1(kws, "手机 case"))
+        Assert.False(checkinkws1(kws, "phone case"))
+    End Sub
+
+    <Fact>
+    Public Sub InitRegWritesDefaultsAndReadsBackSetRegUser()
+        RegPath = "Software\TaltaTix\Test"
+        Registry.CurrentUser.DeleteSubKeyTree(RegPath, False)
+        InitReg()
+        Assert.Equal("10", setting_trytime)
+        Assert.Equal("1", setting_setse)
+        Assert.Equal("10", Registry.CurrentUser.OpenSubKey(RegPath).GetValue("setting_trytime"))
+
+        setting_user = "user1" : setting_pass = "pass1" : setting_htmlogin = "1"
+        setting_issave = "1" : setting_autologin = "1" : setting_loginmode = "2"
+        SetRegUser()
+        setting_user = "" : setting_pass = "" : setting_loginmode = ""
+        InitReg()
+        Assert.Equal({"user1", "pass1", "1", "1", "1", "2"}, {setting_user, setting_pass, setting_htmlogin, setting_issave, setting_autologin, setting_loginmode})
+        Registry.CurrentUser.DeleteSubKeyTree(RegPath, False)
+    End Sub
+
+End Class
