@@ -31,6 +31,13 @@ Public Class BaseFunTests
     End Sub
 
     <Fact>
+    Public Sub GetMacGivesTheAddressOfAnAdapterThatIsUp()
+        Dim mac As String = GetMac()
+        Assert.Matches("^[0-9A-F]{2}(-[0-9A-F]{2}){5}$", mac)
+        Assert.NotEqual("00-00-00-00-00-00", mac)
+    End Sub
+
+    <Fact>
     Public Sub InitRegWritesDefaultsAndReadsBackSetRegUser()
         RegPath = "Software\TaltaTix\Test"
         Registry.CurrentUser.DeleteSubKeyTree(RegPath, False)
