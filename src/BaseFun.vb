@@ -393,6 +393,7 @@ Module BaseFun
             Dim myStreamReader As New StreamReader(myWebStream, System.Text.Encoding.GetEncoding(encode))
 
             GetHttpPage = myStreamReader.ReadToEnd
+            myStreamReader.Close()
         Catch ex As Exception
             GetHttpPage = ex.ToString
 
@@ -428,6 +429,7 @@ Module BaseFun
             myStreamReader = New StreamReader(myWebStream, System.Text.Encoding.GetEncoding(encode))
 
             GetHttpProxy = myStreamReader.ReadToEnd
+            myStreamReader.Close()
         Catch ex As Exception
             GetHttpProxy = ex.ToString
         End Try

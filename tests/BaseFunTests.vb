@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Net
 Imports Microsoft.Win32
 Imports 百度后台关键词挖掘工具
 
@@ -9,6 +10,27 @@ Public Class BaseFunTests
         Assert.Equal("12", GetMemo("a[12]b[34]", "[", "]"))
         Assert.Equal("", GetMemo("a12]b", "[", "]"))
         Assert.Equal("", GetMemo("a[12b", "[", "]"))
+    End Sub
+
+    <Fact>
+    Public Sub GetHttpPageDecodesGb2312AndGivesTheErrorWhenClosed()
+        Using server As New PageServer("找到相关结果约7个")
+            ' each fetch gives its connection back, so a third one in a row still gets through
+            For i As Integer = 1 To 3
+                Assert.Equal("找到相关结果约7个", GetHttpPage("http://www.baidu.com/", "gb2312"))
+            Next
+            WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", PageServer.Port + 1)
+            Assert.StartsWith("System.Net.WebException", GetHttpPage("http://www.baidu.com/", "gb2312"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GetHttpProxyFetchesThroughTheProxyItIsGiven()
+        Using server As New PageServer("找到相关网页约5篇")
+            WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", PageServer.Port + 1)
+            Assert.Equal("找到相关网页约5篇", GetHttpProxy("http://www.baidu.com/", "gb2312", "127.0.0.1:" & PageServer.Port))
+            Assert.Equal({"www.baidu.com"}, server.Hosts.ToArray)
+        End Using
     End Sub
 
     <Fact>
