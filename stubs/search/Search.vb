@@ -39,9 +39,10 @@ Module Search
     ' 含有 wd 每个词的行数
     Function CountPages(ByVal pages() As String, ByVal wd As String) As Integer
         Dim n As Integer = 0
+        Dim words() As String = Split(Trim(wd), " ")
         For Each line As String In pages
             Dim all As Boolean = True
-            For Each word As String In Split(Trim(wd), " ")
+            For Each word As String In words
                 If word <> "" And InStr(line, word, CompareMethod.Text) = 0 Then all = False
             Next
             If all Then n = n + 1
