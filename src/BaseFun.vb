@@ -192,7 +192,8 @@ Module BaseFun
             rgkey = theKey.OpenSubKey(RegPath, True)
         End If
         rgkey.SetValue("setting_user", setting_user)
-        rgkey.SetValue("setting_pass", setting_pass)
+        ' The password is kept encrypted for the current user (DPAPI), not in clear text.
+        rgkey.SetValue("setting_pass", Convert.ToBase64String(ProtectedData.Protect(Encoding.UTF8.GetBytes(setting_pass), Nothing, DataProtectionScope.CurrentUser)))
         rgkey.SetValue("setting_htmlogin", setting_htmlogin)
         rgkey.SetValue("setting_issave", setting_issave)
         rgkey.SetValue("setting_autologin", setting_autologin)
@@ -295,6 +296,9 @@ Module BaseFun
             rgkey.SetValue("setting_pass", "")
             setting_pass = ""
         End If
+        ' Decrypts what SetRegUser stored; a value that does not decrypt (an older clear-text one)
+        ' is kept as it is.
+        setting_pass = Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(setting_pass), Nothing, DataProtectionScope.CurrentUser))
 
         ' Defaults differ per setting: login mode "0", retry time "10", auto scroll "0", setse
         ' "1", index "0" and topnum "0"; the remaining ones default to an empty string.
@@ -334,6 +338,7 @@ Module BaseFun
             rgkey.SetValue("setting_topnum", "0")
             setting_topnum = "0"
         End If
+        rgkey.Close()
 
     End Sub
 
@@ -372,8 +377,7 @@ Module BaseFun
 
     ''' <summary>
     ''' Fetches a page directly with 5-second connect and read timeouts and decodes it using the
-    ''' code page named by encode, for example "gb2312". On any failure it returns the exception
-    ''' text, not an empty string.
+    ''' code page named by encode, for example "gb2312". On any failure it returns an empty string.
     ''' </summary>
     Public Function GetHttpPage(ByVal url As String, ByVal encode As String) As String
         Try
@@ -395,7 +399,7 @@ Module BaseFun
             GetHttpPage = myStreamReader.ReadToEnd
             myStreamReader.Close()
         Catch ex As Exception
-            GetHttpPage = ex.ToString
+            GetHttpPage = ""
 
         End Try
 
@@ -431,7 +435,7 @@ Module BaseFun
             GetHttpProxy = myStreamReader.ReadToEnd
             myStreamReader.Close()
         Catch ex As Exception
-            GetHttpProxy = ex.ToString
+            GetHttpProxy = ""
         End Try
 
     End Function

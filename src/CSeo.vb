@@ -43,8 +43,6 @@ Public Class CSeo
         Dim url As String
         url = "http://www.baidu.com/s?wd=" & System.Web.HttpUtility.UrlEncode(q, System.Text.Encoding.GetEncoding("gb2312")) & "&rn=1&tn=sogouie_dg"
         myStr = GetHttpPage(url, "gb2312")
-        ' GetHttpPage returns the exception text on failure, not an empty string, so a failed
-        ' request goes to the parsing branch and gives an empty result instead of "-1".
         If myStr = "" Then
             GetBaiduS = "-1"
         Else

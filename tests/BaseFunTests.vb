@@ -13,14 +13,14 @@ Public Class BaseFunTests
     End Sub
 
     <Fact>
-    Public Sub GetHttpPageDecodesGb2312AndGivesTheErrorWhenClosed()
+    Public Sub GetHttpPageDecodesGb2312AndGivesEmptyWhenClosed()
         Using server As New PageServer("找到相关结果约7个")
             ' each fetch gives its connection back, so a third one in a row still gets through
             For i As Integer = 1 To 3
                 Assert.Equal("找到相关结果约7个", GetHttpPage("http://www.baidu.com/", "gb2312"))
             Next
             WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", PageServer.Port + 1)
-            Assert.StartsWith("System.Net.WebException", GetHttpPage("http://www.baidu.com/", "gb2312"))
+            Assert.Equal("", GetHttpPage("http://www.baidu.com/", "gb2312"))
         End Using
     End Sub
 
@@ -30,6 +30,7 @@ Public Class BaseFunTests
             WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", PageServer.Port + 1)
             Assert.Equal("找到相关网页约5篇", GetHttpProxy("http://www.baidu.com/", "gb2312", "127.0.0.1:" & PageServer.Port))
             Assert.Equal({"www.baidu.com"}, server.Hosts.ToArray)
+            Assert.Equal("", GetHttpProxy("http://www.baidu.com/", "gb2312", "127.0.0.1:" & (PageServer.Port + 1)))
         End Using
     End Sub
 
@@ -67,10 +68,15 @@ Public Class BaseFunTests
         Assert.Equal("10", setting_trytime)
         Assert.Equal("1", setting_setse)
         Assert.Equal("10", Registry.CurrentUser.OpenSubKey(RegPath).GetValue("setting_trytime"))
+        ' a password stored in clear text before still reads
+        Registry.CurrentUser.OpenSubKey(RegPath, True).SetValue("setting_pass", "pass1234")
+        InitReg()
+        Assert.Equal("pass1234", setting_pass)
 
         setting_user = "user1" : setting_pass = "pass1" : setting_htmlogin = "1"
         setting_issave = "1" : setting_autologin = "1" : setting_loginmode = "2"
         SetRegUser()
+        Assert.DoesNotContain("pass1", CStr(Registry.CurrentUser.OpenSubKey(RegPath).GetValue("setting_pass")))
         setting_user = "" : setting_pass = "" : setting_loginmode = ""
         InitReg()
         Assert.Equal({"user1", "pass1", "1", "1", "1", "2"}, {setting_user, setting_pass, setting_htmlogin, setting_issave, setting_autologin, setting_loginmode})

@@ -1,3 +1,4 @@
+Imports System.Net
 Imports 百度后台关键词挖掘工具
 
 Public Class CSeoTests
@@ -9,6 +10,8 @@ Public Class CSeoTests
             server.Page = "<title>访问出错了</title>"
             Assert.Equal("-1", New CSeo().GetBaiduS("手机"))
             Assert.Equal({"www.baidu.com", "www.baidu.com"}, server.Hosts.ToArray)
+            WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", PageServer.Port + 1)
+            Assert.Equal("-1", New CSeo().GetBaiduS("手机"))
         End Using
     End Sub
 
