@@ -348,12 +348,11 @@ Module BaseFun
         ' string when either one is missing.
         On Error Resume Next
 
-        Dim lastnum As Long
-        Dim firstnum As Long
+        Dim lastnum As Integer
+        Dim firstnum As Integer
         Dim indexfind As Integer
-        Dim returnValue As Long
 
-        If InStr(temp, firststr) > 0 And InStr(temp, firststr) > 0 Then
+        If InStr(temp, firststr) > 0 Then
             firstnum = InStr(temp, firststr)
             If firstnum = 0 Then
                 GetMemo = ""
@@ -362,14 +361,13 @@ Module BaseFun
             ' The search for endstr starts just past the marker, so an endstr inside firststr is
             ' not matched; for "a[12]b" with "[" and "]", firstnum is 2, indexfind 3, lastnum 5,
             ' and Mid takes 2 characters, giving "12".
-            indexfind = CInt(firstnum + Len(firststr))
+            indexfind = firstnum + Len(firststr)
             lastnum = InStr(indexfind, temp, endstr)
             If lastnum = 0 Then
                 GetMemo = ""
                 Exit Function
             End If
-            returnValue = lastnum - indexfind
-            GetMemo = Mid(temp, indexfind, CInt(returnValue))
+            GetMemo = Mid(temp, indexfind, lastnum - indexfind)
         Else
             GetMemo = ""
         End If
