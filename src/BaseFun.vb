@@ -454,10 +454,8 @@ Module BaseFun
             s = IO.File.Open(FileName, FileMode.Open, FileAccess.Read)
             ReDim bin(s.Length - 1)
             s.Read(bin, 0, s.Length)
-            Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
             s.Close()
-            s = Nothing
-            LoadFile = New String(encoding.GetChars(bin))
+            LoadFile = New String(Encoding.Default.GetChars(bin))
         Catch ex As Exception
             LoadFile = ""
         End Try
@@ -467,18 +465,17 @@ Module BaseFun
     ''' Creates or overwrites the file with the text encoded in the system ANSI code page; an empty
     ''' name or any error returns without any signal to the caller.
     ''' </summary>
-    Public Sub SaveToFile(ByRef Conten As String, ByVal FileName As String)
+    Public Sub SaveToFile(ByRef Content As String, ByVal FileName As String)
         If FileName = "" Then
             Exit Sub
         End If
         Try
-            Dim _filenum As IO.FileStream
-            _filenum = IO.File.Create(FileName)
+            Dim stream As IO.FileStream
+            stream = IO.File.Create(FileName)
 
-            Dim bytes() As Byte = Encoding.Default.GetBytes(Conten.ToCharArray)
-            _filenum.Write(bytes, 0, bytes.Length)
-            _filenum.Close()
-            _filenum = Nothing
+            Dim bytes() As Byte = Encoding.Default.GetBytes(Content)
+            stream.Write(bytes, 0, bytes.Length)
+            stream.Close()
         Catch ex As Exception
             Exit Sub
         End Try
