@@ -484,7 +484,7 @@ Module BaseFun
 
     '检测关键词中是否含有某个字符
     Public Function checkinkws(ByVal str1 As String, ByVal str2 As String) As Boolean
-        Dim keyws As Object = Split(str1, vbCrLf)
+        Dim keyws() As String = Split(str1, vbCrLf)
         checkinkws = False
         Dim m As Integer
         For m = 0 To UBound(keyws)
@@ -500,7 +500,7 @@ Module BaseFun
 
     '检测是否关键词所有单词都在str2中
     Public Function checkinkws1(ByVal str1 As String, ByVal str2 As String) As Boolean
-        Dim keyws As Object = Split(str1, vbCrLf)
+        Dim keyws() As String = Split(str1, vbCrLf)
         checkinkws1 = True
         Dim m As Integer
         For m = 0 To UBound(keyws)
