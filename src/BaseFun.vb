@@ -522,19 +522,17 @@ Module BaseFun
     ''' compare cleanly after splitting.
     ''' </summary>
     Public Function checkstrs(ByVal k As String) As String
-        Dim Str As String = ""
+        Dim result As String = ""
         Dim i As Integer
         For i = 1 To Len(k)
             Dim ch As String = Mid(k, i, 1)
             ' The >= 0 test keeps characters whose Asc code comes back negative, which double-byte
             ' characters can produce under a double-byte ANSI code page.
-            If Asc(ch) < 32 And Asc(ch) >= 0 Then
-                Str = Str
-            Else
-                Str = Str & ch
+            If Not (Asc(ch) < 32 And Asc(ch) >= 0) Then
+                result = result & ch
             End If
         Next
-        Return (Str)
+        Return result
     End Function
 
 
