@@ -380,13 +380,11 @@ Module BaseFun
     Public Function GetHttpPage(ByVal url As String, ByVal encode As String) As String
         Try
             '超时等待  
-            Dim Cookie As CookieContainer
             Dim req1 As HttpWebRequest
             req1 = HttpWebRequest.Create(url)
             'Cookie域 
             '此处为发送包的头部信息
-            Cookie = New CookieContainer
-            req1.CookieContainer = Cookie
+            req1.CookieContainer = New CookieContainer
             req1.Timeout = 5000
             req1.UserAgent = "Mozilla/5.0 (Windows; U; Windows NT 6.0; zh-CN; rv:1.9.0.3) Gecko/2008092417 Firefox/3.0.3 (.NET CLR 3.5.30729)"
             req1.ReadWriteTimeout = 5000
@@ -409,19 +407,15 @@ Module BaseFun
     '通过proxy读取网页 
     Public Function GetHttpProxy(ByVal url As String, ByVal encode As String, ByVal proxy As String) As String
         Dim req1 As HttpWebRequest
-        Dim Cookie As CookieContainer
         Dim myWebStream As System.IO.Stream
-        Dim proxyserver As WebProxy
         Dim myStreamReader As StreamReader
         Try
             req1 = HttpWebRequest.Create(url)
             'Cookie域 
             '此处为发送包的头部信息
-            Cookie = New CookieContainer
-            req1.CookieContainer = Cookie
+            req1.CookieContainer = New CookieContainer
 
-            proxyserver = New WebProxy(proxy.Split(":")(0), CInt(proxy.Split(":")(1)))
-            req1.Proxy = proxyserver
+            req1.Proxy = New WebProxy(proxy.Split(":")(0), CInt(proxy.Split(":")(1)))
 
             req1.Timeout = 10000
             req1.ReadWriteTimeout = 10000
