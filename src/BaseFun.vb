@@ -37,9 +37,8 @@ Module BaseFun
     ''' back cut short, since the API fills at most nSize-1 characters and then a null.
     ''' </summary>
     Public Function GetINI(ByVal Section As String, ByVal AppName As String, ByVal lpDefault As String, ByVal FileName As String) As String
-        ' TempStr starts as Nothing, so LSet pads it to 256 spaces, giving the API a buffer of
-        ' known size.
-        Dim TempStr As String : TempStr = LSet(TempStr, 256)
+        ' A buffer of 256 spaces for the API to write into.
+        Dim TempStr As String = Space(256)
         GetPrivateProfileString(Section, AppName, lpDefault, TempStr, Len(TempStr), FileName)
         ' The API ends the value with a null character, so the text before it is the result: value
         ' "abc" gives "abc" + null + spaces, InStr returns 4, and Left keeps 3 characters.
